@@ -65,8 +65,7 @@ Public Class RDStartup
                 mReportDesigner.Run(mOfflinemode)
                 Return
             Else
-                Dim loggedOn = Logon()
-                If loggedOn = True Then
+                If Logon() = True Then
                     ' When the server enforces per-tool access and this tool is not allowed,
                     ' the user is told why and logged off. The splash has not been shown yet,
                     ' so returning early is fine.
