@@ -33,11 +33,9 @@ Namespace com.sap.bi.et.common.BExMsg
     End Class
 
     Public Class BExAssertMessagePopup
-        Private Shared mTitle, mTraceFile, mToolInfo As String, mOwner As IWin32Window
         Public Shared Property DisplayToolInfo As Boolean
 
         Public Shared Sub Init(ByVal iTitle As String, ByVal iTraceFile As String, ByVal iOwner As IWin32Window, ByVal iToolInfo As String)
-            mTitle = iTitle : mTraceFile = iTraceFile : mOwner = iOwner : mToolInfo = iToolInfo
         End Sub
     End Class
 

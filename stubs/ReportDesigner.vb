@@ -16,7 +16,7 @@ Namespace com.sap.bi.et.ReportDesigner
         Public Shared ReadOnly Property RDAssemblyVersionNumber As String = GetType(RDCommon).Assembly.GetName.Version.ToString
 
         Public Shared Function GetTextFromBW(ByVal iNumber As String, ByVal iDefaultText As String, ByVal iP1 As String, ByVal iP2 As String, ByVal iP3 As String, ByVal iP4 As String) As String
-            Dim lText = CommunicationFactory.SAPConnection?.CustomPropertyGet(iNumber)
+            Dim lText = CommunicationFactory.SAPConnection.CustomPropertyGet(iNumber)
             Return If(lText = "", iDefaultText, lText)
         End Function
     End Class
